@@ -42,6 +42,11 @@ Public Class Form1Tests
         Loop
     End Sub
 
+    Private Sub AttendiTick()
+        Dim fine As Date = Date.Now.AddSeconds(1)
+        Attendi(Function() Date.Now > fine)
+    End Sub
+
     Private Function Stato() As Label
         Return CType(monitor.Controls("lblSituazione"), Label)
     End Function
@@ -49,6 +54,18 @@ Public Class Form1Tests
     Private Function LeggiLog() As String()
         Return File.ReadAllLines(Path.Combine("LOG", "MonitorLog_" + Date.Now.ToString("yyyyMMdd") + ".txt"))
     End Function
+
+    Private Function Conta(ByVal msg As String) As Integer
+        Return LeggiLog().Count(Function(r) Text.RegularExpressions.Regex.IsMatch(r, Ora + Text.RegularExpressions.Regex.Escape(msg) + "$"))
+    End Function
+
+    Private Sub ConTrasmettiRicevi()
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TrasmettiRicevi.exe"), "TrasmettiRicevi.exe")
+    End Sub
+
+    Private Sub Connetti()
+        File.WriteAllText("device.connected", String.Empty)
+    End Sub
 
     <Fact>
     Public Sub AvvioScriveIlLogEAttendeLaConnessione()
@@ -91,6 +108,57 @@ Public Class Form1Tests
         monitor.LeggiParametri()
 
         Assert.Equal(appare, monitor.AppareMonitor)
+    End Sub
+
+    <Fact>
+    Public Sub ConnessioneAvviaUnaTrasmissioneERiportaIlSuoLog()
+        ConTrasmettiRicevi()
+        monitor.Show()
+        Connetti()
+        Attendi(Function() Stato().Text = "Trasmissione Terminata")
+        AttendiTick()
+
+        Dim righe As String() = LeggiLog()
+        Dim logTrasmissione As String() = File.ReadAllLines("log.txt")
+        Assert.NotEmpty(logTrasmissione)
+        Assert.Equal(1, Conta("AVVIO TRASMISSIONE ..."))
+        Dim inizio As Integer = Array.FindIndex(righe, Function(r) r.EndsWith("AVVIO TRASMISSIONE ..."))
+        Assert.Equal(logTrasmissione, righe.Skip(inizio + 1).Take(logTrasmissione.Length))
+        Assert.Matches(Ora + "TRASMISSIONE TERMINATA$", righe(inizio + logTrasmissione.Length + 1))
+        Assert.Equal(inizio + logTrasmissione.Length + 2, righe.Length)
+        Assert.Equal(Color.GreenYellow, Stato().BackColor)
+    End Sub
+
+    <Fact>
+    Public Sub SenzaTrasmettiRiceviLaTrasmissioneFallisceUnaVolta()
+        monitor.Show()
+        Connetti()
+        Attendi(Function() Stato().Text = "ERRORE in Trasmissione")
+        AttendiTick()
+
+        Assert.Equal("ERRORE in Trasmissione", Stato().Text)
+        Assert.Equal(Color.Red, Stato().BackColor)
+        Assert.Equal(1, Conta("AVVIO TRASMISSIONE ..."))
+        Assert.Equal(1, Conta("ERRORE! TRASMISSIONE NON EFFETTUATA"))
+        Assert.Matches(Ora + "Impossibile avviare il file TrasmettiRicevi\.exe: .+$", LeggiLog().Last())
+    End Sub
+
+    <Fact>
+    Public Sub QuandoIlDispositivoSeNeVaAttendeLaProssimaConnessione()
+        ConTrasmettiRicevi()
+        monitor.Show()
+        Connetti()
+        Attendi(Function() Stato().Text = "Trasmissione Terminata")
+        File.Delete("device.connected")
+        Attendi(Function() Stato().Text = "Attesa Connessione ...")
+
+        Assert.Equal(Color.Orange, Stato().BackColor)
+        Assert.Equal(2, Conta("ATTESA CONNESSIONE ..."))
+
+        Connetti()
+        Attendi(Function() Conta("TRASMISSIONE TERMINATA") = 2)
+        Assert.Equal(2, Conta("AVVIO TRASMISSIONE ..."))
+        Assert.Equal("Trasmissione Terminata", Stato().Text)
     End Sub
 
     <Fact>
