@@ -46,8 +46,7 @@ Public Class Form1
     End Sub
 
     Private Sub TimerConn_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerConn.Tick
-        Dim result As Object
-        result = VerificaConnessione()
+        Dim result As Boolean = VerificaConnessione()
 
         If SonoConnesso Then
             If result = True Then
@@ -117,7 +116,7 @@ Public Class Form1
 
     Private Sub ScriviLog(ByVal msg As String, ByVal dataora As Boolean)
         Dim mesg As String
-        Dim filepath As Object
+        Dim filepath As String
 
         mesg = msg
         If dataora Then
@@ -125,7 +124,7 @@ Public Class Form1
         End If
 
         ' Each day gets its own file, named MonitorLog_yyyyMMdd.txt.
-        filepath = System.IO.Path.Combine(Me.PathLog, (Me.PrefFileLog + ("_" + (System.DateTime.Now.ToString("yyyyMMdd") + ".txt"))))
+        filepath = System.IO.Path.Combine(Me.PathLog, Me.PrefFileLog + "_" + System.DateTime.Now.ToString("yyyyMMdd") + ".txt")
         Dim myio As StreamWriter
         myio = New StreamWriter(filepath, True)
         myio.WriteLine(mesg)
